@@ -1,0 +1,31 @@
+Public Class OrcaOffsetTableTests
+
+  ''' <summary>
+  ''' Loads the plug-in file in the Rhino stand-in and runs the command, keeping the command
+  ''' history that RunScript writes.
+  ''' </summary>
+  Private Shared Function RunOrcaOffsetTable(ByRef result As IRhinoCommand.result) As String
+    Dim host As RhinoHost = RhinoHost.LoadPlugIn(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Orca3DOffsetTable.dll"))
+    Assert.Equal(New Guid("ebb1d407-d813-4499-949a-2b5c412d026a"), host.PlugIn.PlugInID())
+    Dim history As New StringWriter()
+    Dim output As TextWriter = Console.Out
+    Console.SetOut(history)
+    Try
+      result = host.RunCommand("OrcaOffsetTable")
+    Finally
+      Console.SetOut(output)
+    End Try
+    Return history.ToString()
+  End Function
+
+  <Fact>
+  Public Sub HostRunsOrcaOffsetTableAndRhinoGetsOneMacroWithTheWholeScript()
+    Dim result As IRhinoCommand.result
+    Dim macro As String = RunOrcaOffsetTable(result)
+    Assert.Equal(IRhinoCommand.result.success, result)
+    Assert.StartsWith("! -_RunScript (" & vbCrLf, macro)
+    Assert.Equal(macro.IndexOf("-_RunScript ("), macro.LastIndexOf("-_RunScript ("))
+    Assert.Matches("\r\nSub OffsetTable\(successful\)\r\n(.|\n)*\r\nEnd Sub\r\n\)" & Environment.NewLine & "$", macro)
+  End Sub
+
+End Class
