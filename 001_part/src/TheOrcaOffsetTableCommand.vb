@@ -504,10 +504,10 @@ s_script = s_script & "'Now the data rows" & vbCrLf
 ' increment lands on row 1, just under the header.
 s_script = s_script & "PrintRow=0" & vbCrLf
 s_script = s_script & "For i = 0 To NumberOfStations-1" & vbCrLf
-' Here each station's row count is recomputed as the largest count over the buttock columns, and
-' the loop over a then emits that many rows for the station.
+' Here each station's row count is recomputed as the largest count over the buttock and 3D curve
+' columns, as for TotalPrintRows, and the loop over a then emits that many rows for the station.
 s_script = s_script & "  NumberOfPrintRows = NumberOfButtockHts(i,0) 'start with the first buttock" & vbCrLf
-s_script = s_script & "  For j=0 To NumberOfButtocks - 1" & vbCrLf
+s_script = s_script & "  For j=0 To NumberOfButtocks + NumberOf3DCurves - 1" & vbCrLf
 s_script = s_script & "    If NumberOfButtockHts(i,j) > NumberOfPrintRows Then NumberOfPrintRows=NumberOfButtockHts(i,j)" & vbCrLf
 s_script = s_script & "  Next  " & vbCrLf
 ' Row a of a station shows each column's a-th intersection, or a blank when that column has fewer.

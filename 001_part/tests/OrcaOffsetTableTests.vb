@@ -28,4 +28,11 @@ Public Class OrcaOffsetTableTests
     Assert.Matches("\r\nSub OffsetTable\(successful\)\r\n(.|\n)*\r\nEnd Sub\r\n\)" & Environment.NewLine & "$", macro)
   End Sub
 
+  <Fact>
+  Public Sub ButtockTableRowsAreCountedOverTheSameColumnsThatSizedIt()
+    Dim macro As String = RunOrcaOffsetTable(Nothing)
+    Dim counts As String() = Text.RegularExpressions.Regex.Matches(macro, "NumberOfPrintRows = NumberOfButtockHts\(i,0\)[^\n]*\n\s*(For j=0 To [^\r]*)").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+    Assert.Equal({"For j=0 To NumberOfButtocks + NumberOf3DCurves - 1", "For j=0 To NumberOfButtocks + NumberOf3DCurves - 1"}, counts)
+  End Sub
+
 End Class
