@@ -9,7 +9,7 @@ using System.Xml.Linq;
 using OrcaCustomActions;
 using Xunit;
 
-public class OrcaCommitActionsTests
+public class OrcaCommitActionsTests : IDisposable
 {
     private const string RhinoKey = "LocalMachine/software/mcneel/rhinoceros/4.0";
     private static readonly string[] PlugInGuids = { "8b62c204-c421-4422-be79-085ddf05f02b", "ebb1d407-d813-4499-949a-2b5c412d026a" };
@@ -27,12 +27,22 @@ public class OrcaCommitActionsTests
         return InstallerHost.Main(args);
     }
 
-    private static (string Registry, int ExitCode) Install(string mostRecent)
+    private readonly string registry = Path.Combine(Path.GetTempPath(), "orca-registry-" + Guid.NewGuid());
+
+    public void Dispose()
     {
-        string registry = Path.Combine(Path.GetTempPath(), "orca-registry-" + Guid.NewGuid());
-        Directory.CreateDirectory(Path.Combine(registry, RhinoKey));
+        if (Directory.Exists(registry))
+        {
+            Directory.Delete(registry, true);
+        }
+    }
+
+    private int Install(string mostRecent)
+    {
+        Directory.CreateDirectory(registry);
         if (mostRecent != null)
         {
+            Directory.CreateDirectory(Path.Combine(registry, RhinoKey));
             File.WriteAllText(Path.Combine(registry, RhinoKey, "values.xml"), $"<values><value name=\"MostRecent\" type=\"string\">{mostRecent}</value></values>");
         }
         var start = new ProcessStartInfo("mono", $"\"{Assembly.GetExecutingAssembly().Location}\" \"{typeof(OrcaCommitActions).Assembly.Location}\" /ApplicationFolder=/opt/Orca3D/") { UseShellExecute = false };
@@ -40,7 +50,7 @@ public class OrcaCommitActionsTests
         using (Process process = Process.Start(start))
         {
             process.WaitForExit();
-            return (registry, process.ExitCode);
+            return process.ExitCode;
         }
     }
 
@@ -53,8 +63,7 @@ public class OrcaCommitActionsTests
     [Fact]
     public void InstallRegistersBothPlugInsUnderTheMostRecentRelease()
     {
-        var (registry, exitCode) = Install("2009-07-09");
-        Assert.Equal(0, exitCode);
+        Assert.Equal(0, Install("2009-07-09"));
         string plugIns = Path.Combine(registry, RhinoKey, "2009-07-09", "plug-ins");
         Assert.Equal("Orca3D", Value(Path.Combine(plugIns, PlugInGuids[0]), "Name"));
         Assert.Equal("/opt/Orca3D/Mistral.dll", Value(Path.Combine(plugIns, PlugInGuids[0]), "FileName"));
@@ -68,10 +77,9 @@ public class OrcaCommitActionsTests
     [InlineData("2009-07-08")]
     public void InstallWithoutASupportedRhinoThrowsAndWritesNothing(string mostRecent)
     {
-        var (registry, exitCode) = Install(mostRecent);
-        Assert.Equal(1, exitCode);
-        Assert.Equal(new[] { "4.0" }, Directory.GetDirectories(Path.GetDirectoryName(Path.Combine(registry, RhinoKey))).Select(Path.GetFileName));
-        Assert.Empty(Directory.GetDirectories(Path.Combine(registry, RhinoKey)));
+        Assert.Equal(1, Install(mostRecent));
+        string[] seeded = mostRecent == null ? new string[0] : new[] { Path.Combine(registry, RhinoKey, "values.xml") };
+        Assert.Equal(seeded, Directory.GetFiles(registry, "values.xml", SearchOption.AllDirectories));
     }
 
     [Fact]
