@@ -26,7 +26,6 @@ internal partial class Module1
 
 	private static readonly object runtimeLock = new object();
 	private static readonly List<IntPtr> exitCallbacks = new List<IntPtr>();
-	private static readonly List<IntPtr> registeredObjects = new List<IntPtr>();
 	private static readonly nint pointerCookie = new Random().Next(1, int.MaxValue);
 
 	// Sessions and scopes: the runtime's lock, taken with 1 and released with 0. There is no
@@ -222,10 +221,10 @@ internal partial class Module1
 		return null;
 	}
 
-	/// <summary>Rhino keeps the native objects registered with the application.</summary>
+	/// <summary>Rhino registers the native object with its application; the stand-in has no
+	/// native application to hold it, and nothing reads the registration back.</summary>
 	internal static unsafe void a(void* application, ado* instance)
 	{
-		registeredObjects.Add((IntPtr)instance);
 	}
 
 	internal static unsafe void a(agk* doc, ano* objects, cz* xform, bool copy, bool addUndo)
