@@ -699,7 +699,7 @@ internal partial class Module1
 	{
 		if (*(byte*)((nint)curve + 320) != (value ? 1 : 0))
 		{
-			*(sbyte*)((nint)curve + 320) = 1;
+			*(sbyte*)((nint)curve + 320) = (sbyte)(value ? 1 : 0);
 		}
 	}
 

@@ -100,7 +100,7 @@ public partial class NativeCurveObject : MRhinoCurveObject, IDeletable
             curve = owned;
             if (*(byte*)((long)curve + 320) != (value ? (byte)1 : (byte)0))
             {
-                *(sbyte*)((long)curve + 320) = 1;
+                *(sbyte*)((long)curve + 320) = value ? (sbyte)1 : (sbyte)0;
             }
         }
         

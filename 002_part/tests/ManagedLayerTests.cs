@@ -104,6 +104,17 @@ public unsafe class NativeCurveObjectTests : IDisposable
 		Assert.Equal(0, *(byte*)((nint)curve + 320));
 		NativeCurveObject.Wrap(curve, false, false).UpdateDocumentFlag(doc, true);
 		Assert.Equal(1, *(byte*)((nint)curve + 320));
+		NativeCurveObject.Wrap(curve, false, false).UpdateDocumentFlag(doc, false);
+		Assert.Equal(0, *(byte*)((nint)curve + 320));
+	}
+
+	[Fact]
+	public void SetDirtyWritesTheRequestedFlag()
+	{
+		Module1.SetDirty((NativeCurve*)curve, null, true);
+		Assert.Equal(1, *(byte*)((nint)curve + 320));
+		Module1.SetDirty((NativeCurve*)curve, null, false);
+		Assert.Equal(0, *(byte*)((nint)curve + 320));
 	}
 
 	[Fact]
