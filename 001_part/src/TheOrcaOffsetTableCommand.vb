@@ -74,8 +74,7 @@ s_script = s_script & vbTab & "Rhino.Messagebox ""Error Encountered"",,""Orca3D 
 s_script = s_script & "End If" & vbCrLf
 ' Everything up to End Sub is one procedure whose working variables are locals for this run only.
 ' Successful is set to False early, so every Exit Sub taken after that point makes the caller show
-' the error message, and when the plug-in object is missing it is never set at all, which VBScript
-' also treats as false.
+' the error message, and when the plug-in object is missing the Else at the end sets it to False.
 s_script = s_script & "Sub OffsetTable(successful)" & vbCrLf
 s_script = s_script & vbTab & "'Version 1.04" & vbCrLf
 s_script = s_script & vbTab & "'August 12, 2008" & vbCrLf
@@ -83,7 +82,7 @@ s_script = s_script & "  '7/09 Added ability to handle various coordinate orient
 s_script = s_script & "  On Error Resume Next" & vbCrLf
 s_script = s_script & "  Dim orcaPlugIn" & vbCrLf
 ' The plug-in's scripting object is the only source of the boat's orientation vectors, and when
-' IsNull reports no object the whole body of the Sub is skipped.
+' IsNull reports no object the whole body of the Sub is skipped and the Else at the end reports it.
 s_script = s_script & "  Set orcaPlugIn = Rhino.GetPluginObject(""Orca3D"")" & vbCrLf
 s_script = s_script & "  If Not IsNull(orcaPlugIn) Then" & vbCrLf
 s_script = s_script & "    " & vbCrLf
@@ -185,7 +184,7 @@ s_script = s_script & vbTab & vbTab & vbTab & vbTab & "arrCurves(NumberOfOrcaCur
 s_script = s_script & vbTab & vbTab & vbTab & "End If" & vbTab & vbTab & vbTab & vbCrLf
 s_script = s_script & vbTab & vbTab & "Next " & vbCrLf
 s_script = s_script & vbTab & vbTab & vbTab & vbTab & "ReDim Preserve arrCurves(NumberOfOrcaCurves-1)" & vbCrLf
-s_script = s_script & vbTab & vbTab & vbTab & vbTab & "If IsNull (arrCurves) Then" & vbCrLf
+s_script = s_script & vbTab & vbTab & vbTab & vbTab & "If NumberOfOrcaCurves = 0 Then" & vbCrLf
 s_script = s_script & vbTab & vbTab & vbTab & vbTab & "Rhino.Messagebox ""No Orca3D Sections.""" & vbCrLf
 s_script = s_script & vbTab & vbTab & vbTab & vbTab & "Exit Sub" & vbCrLf
 s_script = s_script & vbTab & vbTab & vbTab & "End If" & vbCrLf
@@ -548,9 +547,10 @@ s_script = s_script & "'Find the total number of rows in the table" & vbCrLf
 s_script = s_script & "TotalPrintRowsWL=0" & vbCrLf
 s_script = s_script & "For i = 0 To NumberOfStations-1" & vbCrLf
 s_script = s_script & "  'Find the max number of waterline intersections at this station; this is the number of print rows for this station" & vbCrLf
-' TotalPrintRowsWL adds up, for each station, the largest count over the waterline columns.
+' TotalPrintRowsWL adds up, for each station, the largest count over the waterline and 3D curve
+' columns, and the data rows below count over the same columns.
 s_script = s_script & "     NumberOfPrintRows = NumberOfWaterlineHB(i,0) 'start with the first waterline" & vbCrLf
-s_script = s_script & "  For j=0 To NumberOfWaterlines - 1" & vbCrLf
+s_script = s_script & "  For j=0 To NumberOfWaterlines + NumberOf3DCurves - 1" & vbCrLf
 s_script = s_script & "    If NumberOfWaterlineHB(i,j) > NumberOfPrintRows Then NumberOfPrintRows=NumberOfWaterlineHB(i,j)" & vbCrLf
 s_script = s_script & "  Next" & vbCrLf
 s_script = s_script & "      TotalPrintRowsWL = TotalPrintRowsWL + NumberOfPrintRows " & vbCrLf
@@ -578,7 +578,7 @@ s_script = s_script & "'Now the data rows" & vbCrLf
 s_script = s_script & "PrintRow=0" & vbCrLf
 s_script = s_script & "For i = 0 To NumberOfStations-1" & vbCrLf
 s_script = s_script & "  NumberOfPrintRows = NumberOfWaterlineHB(i,0) 'start with the first waterline" & vbCrLf
-s_script = s_script & "  For j=0 To NumberOfWaterlines - 1" & vbCrLf
+s_script = s_script & "  For j=0 To NumberOfWaterlines + NumberOf3DCurves - 1" & vbCrLf
 s_script = s_script & "    If NumberOfWaterlineHB(i,j) > NumberOfPrintRows Then NumberOfPrintRows=NumberOfWaterlineHB(i,j)" & vbCrLf
 s_script = s_script & "  Next  " & vbCrLf
 s_script = s_script & "  For a = 1 To NumberOfPrintRows" & vbCrLf
@@ -609,8 +609,10 @@ s_script = s_script & "'Now Open Excel and put the data into worksheets" & vbCrL
 s_script = s_script & "       ' Launch Excel" & vbCrLf
 s_script = s_script & "          Dim app" & vbCrLf
 ' CreateObject starts Excel through COM automation, and making the application visible lets the
-' user watch the sheets being filled.
+' user watch the sheets being filled. When Excel cannot be started, app holds no object and the
+' Sub ends with successful still False.
 s_script = s_script & "          Set app = CreateObject(""Excel.Application"") 'how do we check for failure here?" & vbCrLf
+s_script = s_script & "          If Not IsObject(app) Then Exit Sub" & vbCrLf
 s_script = s_script & "    " & vbCrLf
 s_script = s_script & "          ' Make it visible" & vbCrLf
 s_script = s_script & "          app.Visible = True" & vbCrLf
@@ -749,11 +751,9 @@ s_script = s_script & vbTab & vbTab & vbTab & vbTab & "For i=4 To TotalPrintRows
 s_script = s_script & "           shaderange = Startcol & i &"":""&Endcol & i" & vbCrLf
 s_script = s_script & "           wb.ActiveSheet.Range(shaderange).Interior.ColorIndex = 15" & vbCrLf
 s_script = s_script & "          Next" & vbCrLf
-s_script = s_script & "    End If" & vbCrLf
-s_script = s_script & "    End If" & vbCrLf
 ' Six inserts at A1 push the whole table down six rows, leaving rows 1 to 6 free for the title
 ' block, so the title merged earlier in row 1 ends up in row 7. These inserts act on the active
-' sheet and sit outside the buttock-table tests.
+' sheet and sit inside the buttock-table tests, so only a written buttock sheet gets them.
 s_script = s_script & "    Dim extrarows" & vbCrLf
 s_script = s_script & "    Set extrarows = wb.ActiveSheet.Range(""A1"")" & vbCrLf
 s_script = s_script & "    'add in the new rows on top" & vbCrLf
@@ -818,6 +818,8 @@ s_script = s_script & "    Dim PrintTolerancerng2" & vbCrLf
 s_script = s_script & "    Set PrintTolerancerng2 = wb.ActiveSheet.Range(""D5"")" & vbCrLf
 s_script = s_script & "    PrintTolerancerng2.value = Rhino.UnitAbsoluteTolerance ()" & vbCrLf
 s_script = s_script & "    PrintTolerancerng2.HorizontalAlignment = -4131" & vbCrLf
+s_script = s_script & "    End If" & vbCrLf
+s_script = s_script & "    End If" & vbCrLf
 s_script = s_script & "    " & vbCrLf
 ' The waterline sheet repeats the buttock sheet's layout, using TotalPrintRowsWL, WaterlinePrint
 ' and the waterline plus 3D column count. The two blocks share no code, so a layout change must be
@@ -933,10 +935,8 @@ s_script = s_script & vbTab & vbTab & vbTab & vbTab & "For i=4 To TotalPrintRows
 s_script = s_script & "           shaderange = Startcol & i &"":""&Endcol & i" & vbCrLf
 s_script = s_script & "           wb.ActiveSheet.Range(shaderange).Interior.ColorIndex = 15" & vbCrLf
 s_script = s_script & "          Next" & vbCrLf
-s_script = s_script & "      End If" & vbCrLf
-s_script = s_script & " End If" & vbCrLf
-' These six inserts act on whatever sheet is now active, which is sheet 2 only when the waterline
-' branch selected it.
+' These six inserts act on the active sheet, sheet 2, and sit inside the waterline-table tests
+' that selected it.
 s_script = s_script & "Dim extrarows2" & vbCrLf
 s_script = s_script & "    Set extrarows2 = wb.ActiveSheet.Range(""A1"")" & vbCrLf
 s_script = s_script & "    'add in the new rows on top" & vbCrLf
@@ -995,6 +995,8 @@ s_script = s_script & "    Dim PrintTolerancerng4" & vbCrLf
 s_script = s_script & "    Set PrintTolerancerng4 = wb.ActiveSheet.Range(""D5"")" & vbCrLf
 s_script = s_script & "    PrintTolerancerng4.value = Rhino.UnitAbsoluteTolerance ()" & vbCrLf
 s_script = s_script & "    PrintTolerancerng4.HorizontalAlignment = -4131" & vbCrLf
+s_script = s_script & "      End If" & vbCrLf
+s_script = s_script & " End If" & vbCrLf
 s_script = s_script & "'Delete any empty worksheets" & vbCrLf
 s_script = s_script & "Dim sh " & vbCrLf
 ' Any sheet with no non-empty cell, such as a default sheet that received neither table, is
@@ -1018,12 +1020,12 @@ s_script = s_script & " " & vbCrLf
 s_script = s_script & vbTab & vbTab & "successful=True" & vbCrLf
 s_script = s_script & vbTab & vbTab & vbCrLf
 s_script = s_script & vbTab & vbTab & vbCrLf
+s_script = s_script & "End If " & vbCrLf
 s_script = s_script & "  Else" & vbCrLf
 s_script = s_script & "    successful = False" & vbCrLf
 s_script = s_script & "    Rhino.MessageBox ""Orca3D Plug-in Not Found"", 48, ""Offset Table Error""" & vbCrLf
 s_script = s_script & "  End If" & vbCrLf
 s_script = s_script & "    " & vbCrLf
-s_script = s_script & "End If " & vbCrLf
 s_script = s_script & "End Sub" & vbCrLf
 ' The closing parenthesis ends the inline script that the -_RunScript ( prefix opened at the start
 ' of the string.
