@@ -90,18 +90,13 @@ public partial class NativeCurveObject : MRhinoCurveObject, IDeletable
     unsafe public void UpdateDocumentFlag(MRhinoDoc doc, [MarshalAs(UnmanagedType.U1)] bool value)
     {
         IntPtr docPointer = doc.InternalPointer;
-        docPointer.ToPointer();
-        NativeCurve* curve, owned;
+        NativeCurve* owned;
         owned = this.OwnedCurvePointer;
         // Only an owned curve is written to. When OwnedCurvePointer is null, the call returns
         // without effect.
         if (null != owned)
         {
-            curve = owned;
-            if (*(byte*)((long)curve + 320) != (value ? (byte)1 : (byte)0))
-            {
-                *(sbyte*)((long)curve + 320) = value ? (sbyte)1 : (sbyte)0;
-            }
+            Module1.SetDirty(owned, (agk*)docPointer.ToPointer(), value);
         }
         
     }
