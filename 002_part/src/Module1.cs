@@ -76,48 +76,30 @@ internal partial class Module1
 	/// value that yields false.
 	/// </summary>
 	[return: MarshalAs(UnmanagedType.U1)]
-	internal static bool IsUnset()
+	internal static bool IsSet()
 	{
-		int num;
-		if (kd == uint.MaxValue)
-		{
-			num = 0;
-		}
-		else
-		{
-			num = 1;
-		}
-		return (byte)num != 0;
+		return kd != uint.MaxValue;
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool IsStateOne()
 	{
-		return (byte)((kd == 1) ? 1 : 0) != 0;
+		return kd == 1;
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool IsStateZero()
 	{
-		return (byte)((kd == 0) ? 1 : 0) != 0;
+		return kd == 0;
 	}
 
 	/// <summary>
-	/// Same test as IsUnset, applied to j7.
+	/// Same test as IsSet, applied to j7.
 	/// </summary>
 	[return: MarshalAs(UnmanagedType.U1)]
-	internal static bool IsSecondUnset()
+	internal static bool IsSecondSet()
 	{
-		int num;
-		if (j7 == uint.MaxValue)
-		{
-			num = 0;
-		}
-		else
-		{
-			num = 1;
-		}
-		return (byte)num != 0;
+		return j7 != uint.MaxValue;
 	}
 
 	/// <summary>
@@ -128,42 +110,15 @@ internal partial class Module1
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool IsIdle()
 	{
-		int num;
 		if (kd == uint.MaxValue)
 		{
-			num = 0;
+			return true;
 		}
-		else
-		{
-			num = 1;
-		}
-		if ((byte)num == 0)
+		if (j7 != uint.MaxValue)
 		{
 			return true;
 		}
-		int num2;
-		if (j7 == uint.MaxValue)
-		{
-			num2 = 0;
-		}
-		else
-		{
-			num2 = 1;
-		}
-		if ((byte)num2 != 0)
-		{
-			return true;
-		}
-		int num3;
-		if ((byte)((kd == 1) ? 1 : 0) == 0 && (byte)((kd == 0) ? 1 : 0) == 0)
-		{
-			num3 = 1;
-		}
-		else
-		{
-			num3 = 0;
-		}
-		return (byte)num3 != 0;
+		return kd != 1 && kd != 0;
 	}
 
 	/// <summary>
@@ -171,7 +126,6 @@ internal partial class Module1
 	/// </summary>
 	internal static unsafe int Touch(void* value)
 	{
-		GC.KeepAlive(int.MaxValue);
 		return 0;
 	}
 
@@ -183,16 +137,7 @@ internal partial class Module1
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool NeedsReinit()
 	{
-		int num;
-		if (bx() && !abb || bw() && !abv && (int)ka == 0)
-		{
-			num = 1;
-		}
-		else
-		{
-			num = 0;
-		}
-		return (byte)num != 0;
+		return bx() && !abb || bw() && !abv && ka == 0;
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
@@ -433,16 +378,7 @@ internal partial class Module1
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool HasInstance()
 	{
-		int num;
-		if (bi() == null)
-		{
-			num = 0;
-		}
-		else
-		{
-			num = 1;
-		}
-		return (byte)num != 0;
+		return bi() != null;
 	}
 
 	[DebuggerStepThrough]
@@ -527,12 +463,10 @@ internal partial class Module1
 	[DebuggerStepThrough]
 	internal static unsafe int InitEncodedPointerA()
 	{
-		bool flag = true;
 		int num = 0;
-		if (EnsureAndCheck() == flag)
+		if (EnsureAndCheck())
 		{
-			IntPtr intPtr = Marshal.AllocHGlobal(128);
-			agm = (delegate*<void>*)_encode_pointer(intPtr.ToPointer());
+			agm = (delegate*<void>*)_encode_pointer(Marshal.AllocHGlobal(128).ToPointer());
 			agu = agm;
 			afr = 32u;
 			num = 1;
@@ -543,11 +477,9 @@ internal partial class Module1
 	[DebuggerStepThrough]
 	internal static unsafe int InitEncodedPointerB()
 	{
-		bool flag = true;
-		if (EnsureAndCheck() == flag)
+		if (EnsureAndCheck())
 		{
-			IntPtr intPtr = Marshal.AllocHGlobal(128);
-			ShutdownCallback = (delegate*<void>*)_encode_pointer(intPtr.ToPointer());
+			ShutdownCallback = (delegate*<void>*)_encode_pointer(Marshal.AllocHGlobal(128).ToPointer());
 			StartupCallback = ShutdownCallback;
 			Flags = 32u;
 		}
@@ -573,7 +505,7 @@ internal partial class Module1
 
 	internal static void ThrowIfHResult(int hresult)
 	{
-		if (unchecked((uint)hresult) == 2147024882)
+		if (hresult == -2147024882)
 		{
 			c();
 		}
@@ -594,7 +526,7 @@ internal partial class Module1
 			value = a(*(int*)source, a(num));
 		}
 		*(int*)target = (int)value;
-		if ((byte)((*(int*)source == 0) ? 1 : 0) == 0 && (byte)(((nint)value == 0) ? 1 : 0) != 0)
+		if (*(int*)source != 0 && value == null)
 		{
 			ThrowIfHResult(-2147024882);
 		}
@@ -617,7 +549,7 @@ internal partial class Module1
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static unsafe bool IsNullString(aox* text)
 	{
-		return (byte)((*(int*)text == 0) ? 1 : 0) != 0;
+		return *(int*)text == 0;
 	}
 
 	[SpecialName]
@@ -770,16 +702,7 @@ internal partial class Module1
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static unsafe bool IsTileChanged(te* tile)
 	{
-		int num;
-		if (!a((abj*)tile) && *(double*)((nint)tile + 392) == *(double*)((nint)tile + 400))
-		{
-			num = 0;
-		}
-		else
-		{
-			num = 1;
-		}
-		return (byte)num != 0;
+		return a((abj*)tile) || *(double*)((nint)tile + 392) != *(double*)((nint)tile + 400);
 	}
 
 	/// <summary>
