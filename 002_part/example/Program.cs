@@ -17,7 +17,7 @@ public static class Program
 			Module1.ReadColor((p9*)((nint)Module1.jp + 20)), Module1.ReadColor((p9*)((nint)Module1.jp + 24)), Module1.ReadColor((p9*)((nint)Module1.jp + 28)), *(int*)((nint)Module1.jp + 32));
 
 		var curveObject = new MRhinoObject();
-		ColorStore.a(curveObject, (obj, brep, flag) => { });
+		ColorStore.SetCallback(curveObject, (obj, brep, flag) => { });
 		Console.WriteLine("ClearObjectColor: {0}, callback kept afterwards: {1}", ColorStore.ClearObjectColor(curveObject), ColorStore.Callbacks.TryGetValue(curveObject, out _));
 
 		GripDeletionEvents._Deleted += (sender, e) => Console.WriteLine("Grips deleted from {0}: {1} grips", sender.GetType().Name, e._Deleted.Count);

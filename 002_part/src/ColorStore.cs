@@ -12,20 +12,17 @@ public partial class ColorStore
 	[return: MarshalAs(UnmanagedType.U1)]
 	public static bool ClearObjectColor(MRhinoObject obj)
 	{
-		return a(obj, (TransformBridge.BrepCallback)null);
+		return SetCallback(obj, null);
 	}
 
 	public unsafe static void StoreColors(OnColor first, OnColor second, OnColor third, int mode)
 	{
 		Module1.InitializeSingleton();
-		IntPtr intPtr = new IntPtr(*(int*)((nint)Module1.jp + 20));
-		GCHandle handle = (GCHandle)intPtr;
+		GCHandle handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.jp + 20));
 		handle.Target = first;
-		intPtr = new IntPtr(*(int*)((nint)Module1.jp + 24));
-		handle = (GCHandle)intPtr;
+		handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.jp + 24));
 		handle.Target = second;
-		intPtr = new IntPtr(*(int*)((nint)Module1.jp + 28));
-		handle = (GCHandle)intPtr;
+		handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.jp + 28));
 		handle.Target = third;
 		*(int*)((nint)Module1.jp + 32) = mode;
 	}

@@ -12,7 +12,7 @@ public partial class ColorStore
 	/// Keeps the object's colour callback, or drops it when the callback is null. Fails only
 	/// without an object.
 	/// </summary>
-	internal static bool a(MRhinoObject obj, TransformBridge.BrepCallback callback)
+	internal static bool SetCallback(MRhinoObject obj, TransformBridge.BrepCallback callback)
 	{
 		if (obj == null)
 		{

@@ -37,12 +37,9 @@ public partial class NativeCurveObject : MRhinoCurveObject, IDeletable
     
     unsafe internal void AssignNativePointers(NativeCurve* curve, NativeCurve* owner)
     {
-        IntPtr pointer;
         // A null owner becomes isConst true. For example, passing owner 0 sets only CurvePointer
         // and leaves OwnedCurvePointer null.
-        byte noOwner = 0 == (long)owner ? (byte)1 : (byte)0;
-        pointer = new IntPtr((void*)curve);
-        this.TryAssignPointers(pointer, (bool)(noOwner != 0));
+        this.TryAssignPointers(new IntPtr(curve), owner == null);
     }
     
     [return: MarshalAs(UnmanagedType.U1)]
@@ -50,7 +47,7 @@ public partial class NativeCurveObject : MRhinoCurveObject, IDeletable
     {
         // Assignment succeeds only while both pointers are still null and the new pointer is
         // non-zero. A second call after a successful one returns false and changes nothing.
-        if (!(0 != (long)this.CurvePointer) && !(0 != (long)this.OwnedCurvePointer) && !(pointer == IntPtr.Zero))
+        if (this.CurvePointer == null && this.OwnedCurvePointer == null && pointer != IntPtr.Zero)
         {
             CurvePointer = (NativeCurve*)pointer.ToPointer();
             if (!isConst)
@@ -90,15 +87,12 @@ public partial class NativeCurveObject : MRhinoCurveObject, IDeletable
     unsafe public void UpdateDocumentFlag(MRhinoDoc doc, [MarshalAs(UnmanagedType.U1)] bool value)
     {
         IntPtr docPointer = doc.InternalPointer;
-        NativeCurve* owned;
-        owned = this.OwnedCurvePointer;
         // Only an owned curve is written to. When OwnedCurvePointer is null, the call returns
         // without effect.
-        if (null != owned)
+        if (this.OwnedCurvePointer != null)
         {
-            Module1.SetDirty(owned, (agk*)docPointer.ToPointer(), value);
+            Module1.SetDirty(this.OwnedCurvePointer, (agk*)docPointer.ToPointer(), value);
         }
-        
     }
     
     public bool _Deleted

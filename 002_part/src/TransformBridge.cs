@@ -23,13 +23,6 @@ public class TransformBridge
 
 	public unsafe static void TransformObjects(MRhinoDoc doc, MRhinoXformObjectList objects, OnXform xform, [MarshalAs(UnmanagedType.U1)] bool copy, [MarshalAs(UnmanagedType.U1)] bool addUndo)
 	{
-		IntPtr internalPointer = doc.InternalPointer;
-		void* ptr = internalPointer.ToPointer();
-		IntPtr internalPointer2 = objects.InternalPointer;
-		ano* af = (ano*)internalPointer2.ToPointer();
-		IntPtr internalPointer3 = xform.InternalPointer;
-		cz* u = (cz*)internalPointer3.ToPointer();
-		// copy and addUndo pass through as booleans, unchanged.
-		Module1.a((agk*)ptr, af, u, (copy ? 1 : 0) != 0, (addUndo ? 1 : 0) != 0);
+		Module1.a((agk*)doc.InternalPointer.ToPointer(), (ano*)objects.InternalPointer.ToPointer(), (cz*)xform.InternalPointer.ToPointer(), copy, addUndo);
 	}
 }

@@ -26,8 +26,8 @@ public class ColorStoreTests
 	{
 		MRhinoObject kept = new MRhinoObject(), cleared = new MRhinoObject();
 		TransformBridge.BrepCallback callback = (obj, brep, flag) => { };
-		Assert.True(ColorStore.a(kept, callback));
-		Assert.True(ColorStore.a(cleared, callback));
+		Assert.True(ColorStore.SetCallback(kept, callback));
+		Assert.True(ColorStore.SetCallback(cleared, callback));
 		Assert.True(ColorStore.ClearObjectColor(cleared));
 		Assert.False(ColorStore.Callbacks.TryGetValue(cleared, out _));
 		Assert.True(ColorStore.Callbacks.TryGetValue(kept, out TransformBridge.BrepCallback stillKept));
