@@ -18,12 +18,12 @@ public partial class ColorStore
 	public unsafe static void StoreColors(OnColor first, OnColor second, OnColor third, int mode)
 	{
 		Module1.InitializeSingleton();
-		GCHandle handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.jp + 20));
+		GCHandle handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.SharedColorStore + 20));
 		handle.Target = first;
-		handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.jp + 24));
+		handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.SharedColorStore + 24));
 		handle.Target = second;
-		handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.jp + 28));
+		handle = (GCHandle)new IntPtr(*(int*)((nint)Module1.SharedColorStore + 28));
 		handle.Target = third;
-		*(int*)((nint)Module1.jp + 32) = mode;
+		*(int*)((nint)Module1.SharedColorStore + 32) = mode;
 	}
 }

@@ -27,14 +27,14 @@ internal partial class Module1
 	/// </summary>
 	internal static unsafe void m()
 	{
-		if (jp != null)
+		if (SharedColorStore != null)
 		{
 			for (int offset = 20; offset <= 28; offset += 4)
 			{
-				FreeColorHandle((p9*)((nint)jp + offset));
+				FreeColorHandle((p9*)((nint)SharedColorStore + offset));
 			}
-			FreeBlock(jp);
-			jp = null;
+			FreeBlock(SharedColorStore);
+			SharedColorStore = null;
 		}
 	}
 

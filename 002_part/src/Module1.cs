@@ -2,7 +2,7 @@
  * Support routines called by the plug-in's managed entry points. They cover module load and unload
  * bookkeeping, GC handles kept in native words, a lazily built shared instance with a reference
  * count and monitor lock, and accessors over native structures addressed by byte offset.
- * LoadModule raises the shared count aca and records a failure message in a handle before each
+ * LoadModule raises the shared ModuleCount and records a failure message in a handle before each
  * stage. OnDomainUnload and OnUnloadFailure lower that count and run final cleanup only when it
  * reaches zero. The growable native lists share one layout: base pointer at offset 4, count at 8
  * and capacity at 12, with element strides of 4, 48 or 416 bytes.
@@ -147,17 +147,17 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Zeroing LockDepth makes OnDomainUnload do nothing. ResetGate below zeroes StatusCode so that
+	/// Zeroing Loaded makes OnDomainUnload do nothing. ResetGate below zeroes UnloadStarted so that
 	/// the once-only path there can be taken again.
 	/// </summary>
-	internal static void ResetCounter()
+	internal static void ResetLoaded()
 	{
-		LockDepth = 0;
+		Loaded = 0;
 	}
 
 	internal static void ResetGate()
 	{
-		StatusCode = 0;
+		UnloadStarted = 0;
 	}
 
 	internal static void ClearPending()
@@ -165,22 +165,22 @@ internal partial class Module1
 		IsInitialized = false;
 	}
 
-	internal static void ResetPhaseA()
+	internal static void ResetSecondaryHandle()
 	{
 		SecondaryHandle = (anc.a)0;
 	}
 
-	internal static void ResetPhaseB()
+	internal static void ResetPrimaryHandle()
 	{
 		PrimaryHandle = (anc.a)0;
 	}
 
-	internal static void ResetPhaseC()
+	internal static void ResetTempHandle()
 	{
 		TempHandle = (anc.a)0;
 	}
 
-	internal static void ResetPhaseD()
+	internal static void ResetCurrentHandle()
 	{
 		CurrentHandle = (anc.a)0;
 	}
@@ -235,9 +235,9 @@ internal partial class Module1
 	[ReliabilityContract(Consistency.WillNotCorruptState, Cer.Success)]
 	internal static void OnDomainUnload(object sender, EventArgs args)
 	{
-		if (LockDepth != 0 && Interlocked.Exchange(ref StatusCode, 1) == 0)
+		if (Loaded != 0 && Interlocked.Exchange(ref UnloadStarted, 1) == 0)
 		{
-			bool flag = Interlocked.Decrement(ref aca) == 0;
+			bool flag = Interlocked.Decrement(ref ModuleCount) == 0;
 			a4();
 			if (flag)
 			{
@@ -252,7 +252,7 @@ internal partial class Module1
 	{
 		try
 		{
-			bool flag = Interlocked.Decrement(ref aca) == 0;
+			bool flag = Interlocked.Decrement(ref ModuleCount) == 0;
 			Finish();
 			if (flag)
 			{
@@ -284,7 +284,7 @@ internal partial class Module1
 			}
 			finally
 			{
-				Interlocked.Increment(ref aca);
+				Interlocked.Increment(ref ModuleCount);
 				flag = true;
 			}
 			// A failure before the increment leaves flag false, so only failures from this point
@@ -389,16 +389,16 @@ internal partial class Module1
 			object value = new object();
 			ContextPointer = null;
 			a(value);
-			ThreadId = 0;
+			RefCount = 0;
 		}
-		ThreadId++;
+		RefCount++;
 	}
 
 	[DebuggerStepThrough]
 	internal static void DecrementRefCount()
 	{
-		ThreadId--;
-		if (ThreadId == 0)
+		RefCount--;
+		if (RefCount == 0)
 		{
 			bh();
 		}
@@ -453,8 +453,8 @@ internal partial class Module1
 	[DebuggerStepThrough]
 	internal static void ReleaseRef()
 	{
-		ThreadId--;
-		if (ThreadId == 0)
+		RefCount--;
+		if (RefCount == 0)
 		{
 			bh();
 		}
@@ -1009,7 +1009,7 @@ internal partial class Module1
 
 	internal static unsafe void InitializeSingleton()
 	{
-		if (jp == null)
+		if (SharedColorStore == null)
 		{
 			kl* ptr = (kl*)aqy(40u);
 			bool flag = false;
@@ -1034,14 +1034,14 @@ internal partial class Module1
 					FreeBlock((void*)ptr);
 				}
 			}
-			jp = instance;
+			SharedColorStore = instance;
 			a(b(), (ado*)instance);
 		}
 	}
 
 	internal static unsafe kl* GetSingleton()
 	{
-		return jp;
+		return SharedColorStore;
 	}
 
 	internal static unsafe void RegisterCallback()

@@ -12,9 +12,9 @@ public class ColorStoreTests
 	{
 		OnColor first = new OnColor(1, 2, 3), second = new OnColor(4, 5, 6), third = new OnColor(7, 8, 9);
 		ColorStore.StoreColors(first, second, third, 5);
-		kl* instance = Module1.jp;
+		kl* instance = Module1.SharedColorStore;
 		ColorStore.StoreColors(third, second, first, 6);
-		Assert.True(instance == Module1.jp);
+		Assert.True(instance == Module1.SharedColorStore);
 		Assert.Same(third, Module1.ReadColor((p9*)((nint)instance + 20)));
 		Assert.Same(second, Module1.ReadColor((p9*)((nint)instance + 24)));
 		Assert.Same(first, Module1.ReadColor((p9*)((nint)instance + 28)));

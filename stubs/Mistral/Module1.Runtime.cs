@@ -13,12 +13,12 @@ using RMA.Rhino;
 
 internal partial class Module1
 {
-	internal static unsafe kl* jp;
+	internal static unsafe kl* SharedColorStore;
 	internal static uint kd = uint.MaxValue;
 	internal static uint j7 = uint.MaxValue;
 	internal static bool abb, abv, aei, abr, IsInitialized;
 	internal static aja ka;
-	internal static int aca, LockDepth, StatusCode, ThreadId;
+	internal static int ModuleCount, Loaded, UnloadStarted, RefCount;
 	internal static anc.a PrimaryHandle, SecondaryHandle, TempHandle, CurrentHandle;
 	internal static unsafe void* ContextPointer;
 	internal static unsafe delegate*<void>* agm, agu, StartupCallback, ShutdownCallback;
@@ -72,7 +72,7 @@ internal partial class Module1
 	{
 		FailInitDefaultDomain(module);
 		RegisterUnloadEvents(module);
-		LockDepth = 1;
+		Loaded = 1;
 	}
 
 	/// <summary>Mono has one default appdomain, already running: there is nothing to start.</summary>
