@@ -14,7 +14,7 @@ public static class Program
 	{
 		ColorStore.StoreColors(new OnColor(255, 0, 0), new OnColor(0, 128, 0), new OnColor(0, 0, 255), 2);
 		Console.WriteLine("StoreColors: shared instance keeps {0}, {1}, {2}, mode {3}",
-			Module1.ReadColor((p9*)((nint)Module1.SharedColorStore + 20)), Module1.ReadColor((p9*)((nint)Module1.SharedColorStore + 24)), Module1.ReadColor((p9*)((nint)Module1.SharedColorStore + 28)), *(int*)((nint)Module1.SharedColorStore + 32));
+			Module1.ReadColor((ColorHandle*)((nint)Module1.SharedColorStore + 20)), Module1.ReadColor((ColorHandle*)((nint)Module1.SharedColorStore + 24)), Module1.ReadColor((ColorHandle*)((nint)Module1.SharedColorStore + 28)), *(int*)((nint)Module1.SharedColorStore + 32));
 
 		var curveObject = new MRhinoObject();
 		ColorStore.SetCallback(curveObject, (obj, brep, flag) => { });

@@ -11,11 +11,11 @@ internal partial class Module1
 	/// Builds the shared colour store in its 40-byte block: a colour handle at each of 20, 24 and 28,
 	/// and the mode at 32, zero at first.
 	/// </summary>
-	internal static unsafe kl* b(kl* store)
+	internal static unsafe ColorStoreBlock* b(ColorStoreBlock* store)
 	{
 		for (int offset = 20; offset <= 28; offset += 4)
 		{
-			CreateColorHandle((p9*)((nint)store + offset));
+			CreateColorHandle((ColorHandle*)((nint)store + offset));
 		}
 		*(int*)((nint)store + 32) = 0;
 		return store;
@@ -31,7 +31,7 @@ internal partial class Module1
 		{
 			for (int offset = 20; offset <= 28; offset += 4)
 			{
-				FreeColorHandle((p9*)((nint)SharedColorStore + offset));
+				FreeColorHandle((ColorHandle*)((nint)SharedColorStore + offset));
 			}
 			FreeBlock(SharedColorStore);
 			SharedColorStore = null;
@@ -41,7 +41,7 @@ internal partial class Module1
 	/// <summary>
 	/// Copies a native curve's base part, the 320 bytes before its flag byte.
 	/// </summary>
-	internal static unsafe void a(aaw* target, aaw* source)
+	internal static unsafe void a(CurveBase* target, CurveBase* source)
 	{
 		Buffer.MemoryCopy(source, target, 320, 320);
 	}
@@ -49,7 +49,7 @@ internal partial class Module1
 	/// <summary>
 	/// Copies a tile's base part, the 384 bytes before its own fields.
 	/// </summary>
-	internal static unsafe void a(abj* target, abj* source)
+	internal static unsafe void a(TileBase* target, TileBase* source)
 	{
 		Buffer.MemoryCopy(source, target, 384, 384);
 	}
@@ -57,7 +57,7 @@ internal partial class Module1
 	/// <summary>
 	/// Grows a tile list to the given capacity, keeping its items.
 	/// </summary>
-	internal static unsafe void aqt(bi* list, int capacity)
+	internal static unsafe void aqt(TileList* list, int capacity)
 	{
 		*(int*)((nint)list + 4) = (int)AllocateTiles(list, GetBase(list), capacity);
 		*(int*)((nint)list + 12) = capacity;
@@ -69,7 +69,7 @@ internal partial class Module1
 		*(int*)((nint)list + 12) = capacity;
 	}
 
-	internal static unsafe void a(ake* list, int capacity)
+	internal static unsafe void a(SlotList* list, int capacity)
 	{
 		*(int*)((nint)list + 4) = (int)Reallocate(list, (ry**)*(int*)((nint)list + 4), capacity);
 		*(int*)((nint)list + 12) = capacity;
@@ -78,23 +78,23 @@ internal partial class Module1
 	/// <summary>
 	/// The count of a list of ints and of a list of 4-byte pointers, and the address of an item.
 	/// </summary>
-	internal static unsafe int a(uo* list)
+	internal static unsafe int a(IntList* list)
 	{
 		return *(int*)((nint)list + 8);
 	}
 
-	internal static unsafe int a(a7* list)
+	internal static unsafe int a(TilePointerList* list)
 	{
 		return *(int*)((nint)list + 8);
 	}
 
-	internal static unsafe int* a(uo* list, int index)
+	internal static unsafe int* a(IntList* list, int index)
 	{
 		return (int*)((nint)index * 4L + *(int*)((nint)list + 4));
 	}
 
-	internal static unsafe abj** a(a7* list, int index)
+	internal static unsafe TileBase** a(TilePointerList* list, int index)
 	{
-		return (abj**)((nint)index * 4L + *(int*)((nint)list + 4));
+		return (TileBase**)((nint)index * 4L + *(int*)((nint)list + 4));
 	}
 }

@@ -22,7 +22,7 @@ internal partial class Module1
 	/// first word triggers the call with 1. CloseSession repeats that test before making the
 	/// matching call with 0 on the stored second word.
 	/// </summary>
-	internal static unsafe mw* OpenSession(mw* session)
+	internal static unsafe Session* OpenSession(Session* session)
 	{
 		*(int*)session = 0;
 		*(int*)session = j();
@@ -35,7 +35,7 @@ internal partial class Module1
 		return session;
 	}
 
-	internal static unsafe void CloseSession(mw* session)
+	internal static unsafe void CloseSession(Session* session)
 	{
 		if (*(int*)session != 0)
 		{
@@ -47,13 +47,13 @@ internal partial class Module1
 	/// EnterScope and ExitScope, like InvokeGuarded and LeaveGuard, bracket work with the same
 	/// call, taking 1 on entry and 0 on exit. The scope pointer is returned untouched.
 	/// </summary>
-	internal static unsafe nd* EnterScope(nd* scope)
+	internal static unsafe Scope* EnterScope(Scope* scope)
 	{
 		a(null, 1u, 0);
 		return scope;
 	}
 
-	internal static unsafe void ExitScope(nd* scope)
+	internal static unsafe void ExitScope(Scope* scope)
 	{
 		a(null, 0u, 0);
 	}
@@ -371,14 +371,14 @@ internal partial class Module1
 	internal static unsafe void StoreValue(object value)
 	{
 		ContextPointer = null;
-		a(value);
+		StoreSharedInstance(value);
 	}
 
 	[DebuggerStepThrough]
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool HasInstance()
 	{
-		return bi() != null;
+		return GetSharedInstance() != null;
 	}
 
 	[DebuggerStepThrough]
@@ -388,7 +388,7 @@ internal partial class Module1
 		{
 			object value = new object();
 			ContextPointer = null;
-			a(value);
+			StoreSharedInstance(value);
 			RefCount = 0;
 		}
 		RefCount++;
@@ -400,20 +400,20 @@ internal partial class Module1
 		RefCount--;
 		if (RefCount == 0)
 		{
-			bh();
+			FreeSharedInstance();
 		}
 	}
 
 	[DebuggerStepThrough]
 	internal static void LockInstance()
 	{
-		Monitor.Enter(bi());
+		Monitor.Enter(GetSharedInstance());
 	}
 
 	[DebuggerStepThrough]
 	internal static void UnlockInstance()
 	{
-		Monitor.Exit(bi());
+		Monitor.Exit(GetSharedInstance());
 	}
 
 	[DebuggerStepThrough]
@@ -423,7 +423,7 @@ internal partial class Module1
 		bool result = false;
 		if (HasInstance())
 		{
-			Monitor.Enter(bi());
+			Monitor.Enter(GetSharedInstance());
 			result = true;
 		}
 		return result;
@@ -436,7 +436,7 @@ internal partial class Module1
 		bool result = false;
 		if (HasInstance())
 		{
-			Monitor.Exit(bi());
+			Monitor.Exit(GetSharedInstance());
 			result = true;
 		}
 		return result;
@@ -456,7 +456,7 @@ internal partial class Module1
 		RefCount--;
 		if (RefCount == 0)
 		{
-			bh();
+			FreeSharedInstance();
 		}
 	}
 
@@ -621,13 +621,13 @@ internal partial class Module1
 	{
 		if ((nint)source != (nint)target)
 		{
-			a((aaw*)target, (aaw*)source);
+			a((CurveBase*)target, (CurveBase*)source);
 			*(byte*)((nint)target + 320) = *(byte*)((nint)source + 320);
 		}
 		return target;
 	}
 
-	internal static unsafe void SetDirty(NativeCurve* curve, agk* doc, [MarshalAs(UnmanagedType.U1)] bool value)
+	internal static unsafe void SetDirty(NativeCurve* curve, NativeDoc* doc, [MarshalAs(UnmanagedType.U1)] bool value)
 	{
 		if (*(byte*)((nint)curve + 320) != (value ? 1 : 0))
 		{
@@ -661,9 +661,9 @@ internal partial class Module1
 	/// A tile is 416 bytes: the base part is copied first, then an int at 384, doubles at 392 and
 	/// 400, and ints at 408 and 412.
 	/// </summary>
-	internal static unsafe te* CopyTile(te* target, te* source)
+	internal static unsafe Tile* CopyTile(Tile* target, Tile* source)
 	{
-		a((abj*)target, (abj*)source);
+		a((TileBase*)target, (TileBase*)source);
 		*(int*)((nint)target + 384) = *(int*)((nint)source + 384);
 		*(double*)((nint)target + 392) = *(double*)((nint)source + 392);
 		*(double*)((nint)target + 400) = *(double*)((nint)source + 400);
@@ -675,46 +675,46 @@ internal partial class Module1
 	/// <summary>
 	/// GetBlockHeader and GetBlockData both return the same pointer, read from offset 352.
 	/// </summary>
-	internal static unsafe aeb* GetBlockHeader(te* tile)
+	internal static unsafe TileBlock* GetBlockHeader(Tile* tile)
 	{
-		return (aeb*)*(int*)((nint)tile + 352);
+		return (TileBlock*)*(int*)((nint)tile + 352);
 	}
 
-	internal static unsafe aeb* GetBlockData(te* tile)
+	internal static unsafe TileBlock* GetBlockData(Tile* tile)
 	{
-		return (aeb*)*(int*)((nint)tile + 352);
+		return (TileBlock*)*(int*)((nint)tile + 352);
 	}
 
 	/// <summary>
 	/// Passes the ints at 408 and 412 on and returns the one at 408.
 	/// </summary>
-	internal static unsafe int ProcessTile(te* tile, td* target)
+	internal static unsafe int ProcessTile(Tile* tile, td* target)
 	{
 		a(target, *(int*)((nint)tile + 408), *(int*)((nint)tile + 412));
 		return *(int*)((nint)tile + 408);
 	}
 
-	internal static unsafe double GetTileValue(te* tile)
+	internal static unsafe double GetTileValue(Tile* tile)
 	{
 		return *(double*)((nint)tile + 392);
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
-	internal static unsafe bool IsTileChanged(te* tile)
+	internal static unsafe bool IsTileChanged(Tile* tile)
 	{
-		return a((abj*)tile) || *(double*)((nint)tile + 392) != *(double*)((nint)tile + 400);
+		return a((TileBase*)tile) || *(double*)((nint)tile + 392) != *(double*)((nint)tile + 400);
 	}
 
 	/// <summary>
 	/// The copy from 400 into 392 happens before ars is called on the same tile.
 	/// </summary>
-	internal static unsafe void CommitTile(te* tile)
+	internal static unsafe void CommitTile(Tile* tile)
 	{
 		*(double*)((nint)tile + 392) = *(double*)((nint)tile + 400);
-		ars((abj*)tile);
+		ars((TileBase*)tile);
 	}
 
-	internal static unsafe int GetCount(bi* list)
+	internal static unsafe int GetCount(TileList* list)
 	{
 		return *(int*)((nint)list + 8);
 	}
@@ -722,9 +722,9 @@ internal partial class Module1
 	/// <summary>
 	/// No bounds check, unlike TryGetTileAt: index 3 gives base + 1248 (3 × 416).
 	/// </summary>
-	internal static unsafe te* GetItemAt(bi* list, int index)
+	internal static unsafe Tile* GetItemAt(TileList* list, int index)
 	{
-		return (te*)((nint)index * 416L + *(int*)((nint)list + 4));
+		return (Tile*)((nint)index * 416L + *(int*)((nint)list + 4));
 	}
 
 	/// <summary>
@@ -735,26 +735,26 @@ internal partial class Module1
 		return (iy*)((nint)index * 48L + *(int*)((nint)list + 4));
 	}
 
-	internal static unsafe abj* FindCell(aeb* block, int row, int column)
+	internal static unsafe TileBase* FindCell(TileBlock* block, int row, int column)
 	{
 		int num = *(int*)((nint)block + 120);
 		int num2 = *(int*)((nint)block + 124);
-		abj* result = null;
+		TileBase* result = null;
 		if (row >= 0 && row < num && column >= 0 && column < num2)
 		{
 			int num3 = num2 * num;
-			if (num3 == a((uo*)((nint)block + 268)))
+			if (num3 == a((IntList*)((nint)block + 268)))
 			{
-				int num4 = a((a7*)((nint)block + 4));
+				int num4 = a((TilePointerList*)((nint)block + 4));
 				if (num4 > 0 && num4 == *(int*)((nint)block + 240))
 				{
 					int num5 = *(int*)((nint)block + 124) * row + column;
 					if (num5 >= 0 && num5 < num3)
 					{
-						int num6 = *a((uo*)((nint)block + 268), num5);
+						int num6 = *a((IntList*)((nint)block + 268), num5);
 						if (num6 >= 0 && num6 < num4)
 						{
-							result = (abj*)*(int*)a((a7*)((nint)block + 4), num6);
+							result = (TileBase*)*(int*)a((TilePointerList*)((nint)block + 4), num6);
 						}
 					}
 				}
@@ -766,20 +766,20 @@ internal partial class Module1
 	/// <summary>
 	/// Returns a pointer into the block at offset 88, not a copy.
 	/// </summary>
-	internal static unsafe lo* GetBounds(aeb* block)
+	internal static unsafe Bounds* GetBounds(TileBlock* block)
 	{
-		return (lo*)((nint)block + 88);
+		return (Bounds*)((nint)block + 88);
 	}
 
 	/// <summary>
 	/// Same formula as FindCell, without any range check.
 	/// </summary>
-	internal static unsafe int ComputeIndex(aeb* block, int row, int column)
+	internal static unsafe int ComputeIndex(TileBlock* block, int row, int column)
 	{
 		return *(int*)((nint)block + 124) * row + column;
 	}
 
-	internal static unsafe rh* GetRegion(aeb* block)
+	internal static unsafe Region* GetRegion(TileBlock* block)
 	{
 		return asa(*(int*)((nint)block + 64));
 	}
@@ -788,12 +788,12 @@ internal partial class Module1
 	/// Casts the handle's target to OnColor; a target of any other type raises
 	/// InvalidCastException.
 	/// </summary>
-	internal static unsafe OnColor ReadColor(p9* handle)
+	internal static unsafe OnColor ReadColor(ColorHandle* handle)
 	{
 		return (OnColor)((GCHandle)new IntPtr(*(int*)handle)).Target;
 	}
 
-	internal static unsafe TransformBridge.BrepCallback ReadCallback(ae7* handle)
+	internal static unsafe TransformBridge.BrepCallback ReadCallback(CallbackHandle* handle)
 	{
 		return (TransformBridge.BrepCallback)((GCHandle)new IntPtr(*(int*)handle)).Target;
 	}
@@ -802,7 +802,7 @@ internal partial class Module1
 	/// Slots are 4 bytes wide; an index outside 0 to count - 1 gives null. Example: with count 5,
 	/// index 5 gives null.
 	/// </summary>
-	internal static unsafe ry** GetSlot(ake* list, int index)
+	internal static unsafe ry** GetSlot(SlotList* list, int index)
 	{
 		ry** result;
 		if (index >= 0 && index < *(int*)((nint)list + 8))
@@ -819,7 +819,7 @@ internal partial class Module1
 	/// <summary>
 	/// The byte size is count &lt;&lt; 2, so 6 slots ask for 24 bytes.
 	/// </summary>
-	internal static unsafe ry** Reallocate(ake* list, ry** items, int count)
+	internal static unsafe ry** Reallocate(SlotList* list, ry** items, int count)
 	{
 		return (ry**)a((void*)items, (uint)(count << 2));
 	}
@@ -827,24 +827,24 @@ internal partial class Module1
 	/// <summary>
 	/// Zeroes the count, the capacity and the base pointer.
 	/// </summary>
-	internal static unsafe void ResetList(bi* list)
+	internal static unsafe void ResetList(TileList* list)
 	{
 		*(int*)((nint)list + 8) = 0;
 		*(int*)((nint)list + 12) = 0;
 		*(int*)((nint)list + 4) = 0;
 	}
 
-	internal static unsafe te* GetTileAt(bi* list, int index)
+	internal static unsafe Tile* GetTileAt(TileList* list, int index)
 	{
-		return (te*)((nint)index * 416L + *(int*)((nint)list + 4));
+		return (Tile*)((nint)index * 416L + *(int*)((nint)list + 4));
 	}
 
-	internal static unsafe te* TryGetTileAt(bi* list, int index)
+	internal static unsafe Tile* TryGetTileAt(TileList* list, int index)
 	{
-		te* result;
+		Tile* result;
 		if (index >= 0 && index < *(int*)((nint)list + 8))
 		{
-			result = (te*)((nint)index * 416L + *(int*)((nint)list + 4));
+			result = (Tile*)((nint)index * 416L + *(int*)((nint)list + 4));
 		}
 		else
 		{
@@ -856,7 +856,7 @@ internal partial class Module1
 	/// <summary>
 	/// Only grows: aqt is called only when the capacity at 12 is smaller than requested.
 	/// </summary>
-	internal static unsafe void EnsureCapacity(bi* list, int capacity)
+	internal static unsafe void EnsureCapacity(TileList* list, int capacity)
 	{
 		if (*(int*)((nint)list + 12) < capacity)
 		{
@@ -867,17 +867,17 @@ internal partial class Module1
 	/// <summary>
 	/// The byte size is count × 416, so 3 tiles ask for 1248 bytes.
 	/// </summary>
-	internal static unsafe te* AllocateTiles(bi* list, te* items, int count)
+	internal static unsafe Tile* AllocateTiles(TileList* list, Tile* items, int count)
 	{
-		return (te*)a((void*)items, (uint)(count * 416));
+		return (Tile*)a((void*)items, (uint)(count * 416));
 	}
 
-	internal static unsafe te* GetBase(bi* list)
+	internal static unsafe Tile* GetBase(TileList* list)
 	{
-		return (te*)*(int*)((nint)list + 4);
+		return (Tile*)*(int*)((nint)list + 4);
 	}
 
-	internal static unsafe void SetCount(bi* list, int count)
+	internal static unsafe void SetCount(TileList* list, int count)
 	{
 		if (count >= 0 && count <= *(int*)((nint)list + 12))
 		{
@@ -919,7 +919,7 @@ internal partial class Module1
 		}
 	}
 
-	internal static unsafe void MoveSlots(ake* list, int destination, int source, int count)
+	internal static unsafe void MoveSlots(SlotList* list, int destination, int source, int count)
 	{
 		if (count > 0 && source >= 0 && destination >= 0 && source != destination)
 		{
@@ -973,14 +973,14 @@ internal partial class Module1
 	}
 
 	[DebuggerStepThrough]
-	internal static unsafe p9* CreateColorHandle(p9* handle)
+	internal static unsafe ColorHandle* CreateColorHandle(ColorHandle* handle)
 	{
 		*(int*)handle = (int)((IntPtr)GCHandle.Alloc(null)).ToPointer();
 		return handle;
 	}
 
 	[DebuggerStepThrough]
-	internal static unsafe void FreeColorHandle(p9* handle)
+	internal static unsafe void FreeColorHandle(ColorHandle* handle)
 	{
 		GCHandle gcHandle = (GCHandle)new IntPtr(*(int*)handle);
 		gcHandle.Free();
@@ -988,14 +988,14 @@ internal partial class Module1
 	}
 
 	[DebuggerStepThrough]
-	internal static unsafe ae7* CreateCallbackHandle(ae7* handle)
+	internal static unsafe CallbackHandle* CreateCallbackHandle(CallbackHandle* handle)
 	{
 		*(int*)handle = (int)((IntPtr)GCHandle.Alloc(null)).ToPointer();
 		return handle;
 	}
 
 	[DebuggerStepThrough]
-	internal static unsafe void FreeCallbackHandle(ae7* handle)
+	internal static unsafe void FreeCallbackHandle(CallbackHandle* handle)
 	{
 		GCHandle gcHandle = (GCHandle)new IntPtr(*(int*)handle);
 		gcHandle.Free();
@@ -1011,9 +1011,9 @@ internal partial class Module1
 	{
 		if (SharedColorStore == null)
 		{
-			kl* ptr = (kl*)aqy(40u);
+			ColorStoreBlock* ptr = (ColorStoreBlock*)aqy(40u);
 			bool flag = false;
-			kl* instance;
+			ColorStoreBlock* instance;
 			try
 			{
 				if (ptr != null)
@@ -1039,7 +1039,7 @@ internal partial class Module1
 		}
 	}
 
-	internal static unsafe kl* GetSingleton()
+	internal static unsafe ColorStoreBlock* GetSingleton()
 	{
 		return SharedColorStore;
 	}
@@ -1050,7 +1050,7 @@ internal partial class Module1
 	}
 
 	[DebuggerStepThrough]
-	internal static unsafe p9* WriteColor(p9* handle, OnColor color)
+	internal static unsafe ColorHandle* WriteColor(ColorHandle* handle, OnColor color)
 	{
 		GCHandle gcHandle = (GCHandle)new IntPtr(*(int*)handle);
 		gcHandle.Target = color;
@@ -1058,7 +1058,7 @@ internal partial class Module1
 	}
 
 	[DebuggerStepThrough]
-	internal static unsafe ae7* WriteCallback(ae7* handle, TransformBridge.BrepCallback callback)
+	internal static unsafe CallbackHandle* WriteCallback(CallbackHandle* handle, TransformBridge.BrepCallback callback)
 	{
 		GCHandle gcHandle = (GCHandle)new IntPtr(*(int*)handle);
 		gcHandle.Target = callback;
@@ -1088,14 +1088,14 @@ internal partial class Module1
 		a(block);
 	}
 
-	internal static unsafe ae7* AllocateCallbackHandle(ae7* handle, TransformBridge.BrepCallback callback)
+	internal static unsafe CallbackHandle* AllocateCallbackHandle(CallbackHandle* handle, TransformBridge.BrepCallback callback)
 	{
 		IntPtr value = (IntPtr)GCHandle.Alloc(callback);
 		*(int*)handle = (int)value.ToPointer();
 		return handle;
 	}
 
-	internal static unsafe TransformBridge.BrepCallback ReadCallbackTarget(ae7* handle)
+	internal static unsafe TransformBridge.BrepCallback ReadCallbackTarget(CallbackHandle* handle)
 	{
 		return (TransformBridge.BrepCallback)((GCHandle)new IntPtr(*(int*)handle)).Target;
 	}

@@ -91,7 +91,7 @@ public partial class NativeCurveObject : MRhinoCurveObject, IDeletable
         // without effect.
         if (this.OwnedCurvePointer != null)
         {
-            Module1.SetDirty(this.OwnedCurvePointer, (agk*)docPointer.ToPointer(), value);
+            Module1.SetDirty(this.OwnedCurvePointer, (NativeDoc*)docPointer.ToPointer(), value);
         }
     }
     

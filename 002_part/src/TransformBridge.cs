@@ -16,13 +16,13 @@ public class TransformBridge
 	/// Reads the 16 bytes in Guid field order: a uint, two ushorts, then eight single bytes copied
 	/// as they are.
 	/// </summary>
-	internal static unsafe Guid ToGuid(xx* data)
+	internal static unsafe Guid ToGuid(NativeGuid* data)
 	{
 		return new Guid(*(uint*)data, *(ushort*)((nint)data + 4), *(ushort*)((nint)data + 6), ((byte*)data)[8], ((byte*)data)[9], ((byte*)data)[10], ((byte*)data)[11], ((byte*)data)[12], ((byte*)data)[13], ((byte*)data)[14], ((byte*)data)[15]);
 	}
 
 	public unsafe static void TransformObjects(MRhinoDoc doc, MRhinoXformObjectList objects, OnXform xform, [MarshalAs(UnmanagedType.U1)] bool copy, [MarshalAs(UnmanagedType.U1)] bool addUndo)
 	{
-		Module1.a((agk*)doc.InternalPointer.ToPointer(), (ano*)objects.InternalPointer.ToPointer(), (cz*)xform.InternalPointer.ToPointer(), copy, addUndo);
+		Module1.a((NativeDoc*)doc.InternalPointer.ToPointer(), (NativeXformObjectList*)objects.InternalPointer.ToPointer(), (NativeXform*)xform.InternalPointer.ToPointer(), copy, addUndo);
 	}
 }

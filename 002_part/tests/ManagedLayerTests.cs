@@ -12,12 +12,12 @@ public class ColorStoreTests
 	{
 		OnColor first = new OnColor(1, 2, 3), second = new OnColor(4, 5, 6), third = new OnColor(7, 8, 9);
 		ColorStore.StoreColors(first, second, third, 5);
-		kl* instance = Module1.SharedColorStore;
+		ColorStoreBlock* instance = Module1.SharedColorStore;
 		ColorStore.StoreColors(third, second, first, 6);
 		Assert.True(instance == Module1.SharedColorStore);
-		Assert.Same(third, Module1.ReadColor((p9*)((nint)instance + 20)));
-		Assert.Same(second, Module1.ReadColor((p9*)((nint)instance + 24)));
-		Assert.Same(first, Module1.ReadColor((p9*)((nint)instance + 28)));
+		Assert.Same(third, Module1.ReadColor((ColorHandle*)((nint)instance + 20)));
+		Assert.Same(second, Module1.ReadColor((ColorHandle*)((nint)instance + 24)));
+		Assert.Same(first, Module1.ReadColor((ColorHandle*)((nint)instance + 28)));
 		Assert.Equal(6, *(int*)((nint)instance + 32));
 	}
 
@@ -146,7 +146,7 @@ public class TransformBridgeTests
 		byte[] bytes = { 0x04, 0xd4, 0xb1, 0xeb, 0x13, 0xd8, 0x99, 0x44, 0x94, 0x9a, 0x2b, 0x5c, 0x41, 0x2d, 0x02, 0x6a };
 		fixed (byte* data = bytes)
 		{
-			Assert.Equal(new Guid("ebb1d404-d813-4499-949a-2b5c412d026a"), TransformBridge.ToGuid((xx*)data));
+			Assert.Equal(new Guid("ebb1d404-d813-4499-949a-2b5c412d026a"), TransformBridge.ToGuid((NativeGuid*)data));
 		}
 	}
 }

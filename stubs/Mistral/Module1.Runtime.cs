@@ -13,7 +13,7 @@ using RMA.Rhino;
 
 internal partial class Module1
 {
-	internal static unsafe kl* SharedColorStore;
+	internal static unsafe ColorStoreBlock* SharedColorStore;
 	internal static uint kd = uint.MaxValue;
 	internal static uint j7 = uint.MaxValue;
 	internal static bool abb, abv, aei, abr, IsInitialized;
@@ -135,17 +135,17 @@ internal partial class Module1
 	}
 
 	// The shared instance, kept in a GC handle.
-	internal static unsafe void a(object value)
+	internal static unsafe void StoreSharedInstance(object value)
 	{
 		ContextPointer = GCHandle.ToIntPtr(GCHandle.Alloc(value)).ToPointer();
 	}
 
-	internal static unsafe object bi()
+	internal static unsafe object GetSharedInstance()
 	{
 		return ContextPointer == null ? null : GCHandle.FromIntPtr(new IntPtr(ContextPointer)).Target;
 	}
 
-	internal static unsafe void bh()
+	internal static unsafe void FreeSharedInstance()
 	{
 		if (ContextPointer != null)
 		{
@@ -227,7 +227,7 @@ internal partial class Module1
 	{
 	}
 
-	internal static unsafe void a(agk* doc, ano* objects, cz* xform, bool copy, bool addUndo)
+	internal static unsafe void a(NativeDoc* doc, NativeXformObjectList* objects, NativeXform* xform, bool copy, bool addUndo)
 	{
 		MNativeObject.FromInternalPointer<MRhinoDoc>((IntPtr)doc).Transforms.Add((MNativeObject.FromInternalPointer<MRhinoXformObjectList>((IntPtr)objects), MNativeObject.FromInternalPointer<OnXform>((IntPtr)xform), copy, addUndo));
 	}
@@ -245,17 +245,17 @@ internal partial class Module1
 	}
 
 	/// <summary>A stand-in tile's base part never changes, so there is nothing to commit.</summary>
-	internal static unsafe bool a(abj* tile)
+	internal static unsafe bool a(TileBase* tile)
 	{
 		return false;
 	}
 
-	internal static unsafe void ars(abj* tile)
+	internal static unsafe void ars(TileBase* tile)
 	{
 	}
 
 	/// <summary>The stand-in has no regions.</summary>
-	internal static unsafe rh* asa(int region)
+	internal static unsafe Region* asa(int region)
 	{
 		return null;
 	}
