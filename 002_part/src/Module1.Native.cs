@@ -11,7 +11,7 @@ internal partial class Module1
 	/// Builds the shared colour store in its 40-byte block: a colour handle at each of 20, 24 and 28,
 	/// and the mode at 32, zero at first.
 	/// </summary>
-	internal static unsafe ColorStoreBlock* b(ColorStoreBlock* store)
+	internal static unsafe ColorStoreBlock* BuildColorStore(ColorStoreBlock* store)
 	{
 		for (int offset = 20; offset <= 28; offset += 4)
 		{
@@ -25,7 +25,7 @@ internal partial class Module1
 	/// Tears the shared colour store down: frees its colour handles and its block, so the next
 	/// InitializeSingleton builds a new one.
 	/// </summary>
-	internal static unsafe void m()
+	internal static unsafe void FreeColorStore()
 	{
 		if (SharedColorStore != null)
 		{

@@ -63,7 +63,7 @@ internal partial class Module1
 		a(null, 1u, 0);
 		// InvokeGuarded makes only the opening call itself; the closing call lives in LeaveGuard,
 		// whose address is passed on here.
-		b((delegate*<void>)(&LeaveGuard));
+		RegisterExitCallback((delegate*<void>)(&LeaveGuard));
 	}
 
 	internal static unsafe void LeaveGuard()
@@ -205,11 +205,11 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Forwards to a4, the same call OnDomainUnload makes.
+	/// Forwards to RunExitCallbacks, the same call OnDomainUnload makes.
 	/// </summary>
 	internal static void Finish()
 	{
-		a4();
+		RunExitCallbacks();
 	}
 
 	/// <summary>
@@ -238,7 +238,7 @@ internal partial class Module1
 		if (Loaded != 0 && Interlocked.Exchange(ref UnloadStarted, 1) == 0)
 		{
 			bool flag = Interlocked.Decrement(ref ModuleCount) == 0;
-			a4();
+			RunExitCallbacks();
 			if (flag)
 			{
 				bk();
@@ -821,7 +821,7 @@ internal partial class Module1
 	/// </summary>
 	internal static unsafe ry** Reallocate(SlotList* list, ry** items, int count)
 	{
-		return (ry**)a((void*)items, (uint)(count << 2));
+		return (ry**)realloc((void*)items, (uint)(count << 2));
 	}
 
 	/// <summary>
@@ -869,7 +869,7 @@ internal partial class Module1
 	/// </summary>
 	internal static unsafe Tile* AllocateTiles(TileList* list, Tile* items, int count)
 	{
-		return (Tile*)a((void*)items, (uint)(count * 416));
+		return (Tile*)realloc((void*)items, (uint)(count * 416));
 	}
 
 	internal static unsafe Tile* GetBase(TileList* list)
@@ -903,7 +903,7 @@ internal partial class Module1
 	/// </summary>
 	internal static unsafe iy* AllocateEntries(z1* list, iy* items, int count)
 	{
-		return (iy*)a((void*)items, (uint)(count * 48));
+		return (iy*)realloc((void*)items, (uint)(count * 48));
 	}
 
 	internal static unsafe iy* GetEntriesBase(z1* list)
@@ -940,7 +940,7 @@ internal partial class Module1
 				// The base pointer is read only after any growth call, so the copy uses the block
 				// as it stands then.
 				int num5 = *(int*)((nint)list + 4);
-				a((void*)((nint)destination * 4L + num5), (void*)((nint)source * 4L + num5), (uint)(count << 2));
+				memmove((void*)((nint)destination * 4L + num5), (void*)((nint)source * 4L + num5), (uint)(count << 2));
 			}
 		}
 	}
@@ -967,7 +967,7 @@ internal partial class Module1
 					a(list, num2);
 				}
 				int num5 = *(int*)((nint)list + 4);
-				a((void*)((nint)destination * 48L + num5), (void*)((nint)source * 48L + num5), (uint)(count * 48));
+				memmove((void*)((nint)destination * 48L + num5), (void*)((nint)source * 48L + num5), (uint)(count * 48));
 			}
 		}
 	}
@@ -1011,14 +1011,14 @@ internal partial class Module1
 	{
 		if (SharedColorStore == null)
 		{
-			ColorStoreBlock* ptr = (ColorStoreBlock*)aqy(40u);
+			ColorStoreBlock* ptr = (ColorStoreBlock*)malloc(40u);
 			bool flag = false;
 			ColorStoreBlock* instance;
 			try
 			{
 				if (ptr != null)
 				{
-					instance = b(ptr);
+					instance = BuildColorStore(ptr);
 					flag = true;
 				}
 				else
@@ -1046,7 +1046,7 @@ internal partial class Module1
 
 	internal static unsafe void RegisterCallback()
 	{
-		b((delegate*<void>)(&m));
+		RegisterExitCallback((delegate*<void>)(&FreeColorStore));
 	}
 
 	[DebuggerStepThrough]
@@ -1070,22 +1070,22 @@ internal partial class Module1
 	/// </summary>
 	internal static unsafe void* AllocateRaw(uint size)
 	{
-		return aqy(size);
+		return malloc(size);
 	}
 
 	internal static unsafe void FreeRaw(void* block)
 	{
-		a(block);
+		free(block);
 	}
 
 	internal static unsafe void* AllocateBlock(uint size)
 	{
-		return aqy(size);
+		return malloc(size);
 	}
 
 	internal static unsafe void FreeBlock(void* block)
 	{
-		a(block);
+		free(block);
 	}
 
 	internal static unsafe CallbackHandle* AllocateCallbackHandle(CallbackHandle* handle, TransformBridge.BrepCallback callback)

@@ -86,7 +86,7 @@ internal partial class Module1
 		AppDomain.CurrentDomain.ProcessExit += handler;
 	}
 
-	internal static unsafe void b(delegate*<void> callback)
+	internal static unsafe void RegisterExitCallback(delegate*<void> callback)
 	{
 		lock (exitCallbacks)
 		{
@@ -95,7 +95,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Runs the registered exit callbacks, the last registered first, once each.</summary>
-	internal static unsafe void a4()
+	internal static unsafe void RunExitCallbacks()
 	{
 		IntPtr[] callbacks;
 		lock (exitCallbacks)
@@ -111,7 +111,7 @@ internal partial class Module1
 
 	internal static void a7()
 	{
-		a4();
+		RunExitCallbacks();
 	}
 
 	internal static unsafe void bk()
@@ -160,22 +160,22 @@ internal partial class Module1
 	}
 
 	// Memory.
-	internal static unsafe void* aqy(uint size)
+	internal static unsafe void* malloc(uint size)
 	{
 		return Marshal.AllocHGlobal((int)size).ToPointer();
 	}
 
-	internal static unsafe void a(void* block)
+	internal static unsafe void free(void* block)
 	{
 		Marshal.FreeHGlobal(new IntPtr(block));
 	}
 
-	internal static unsafe void* a(void* block, uint size)
+	internal static unsafe void* realloc(void* block, uint size)
 	{
 		return (block == null ? Marshal.AllocHGlobal((int)size) : Marshal.ReAllocHGlobal(new IntPtr(block), new IntPtr(size))).ToPointer();
 	}
 
-	internal static unsafe void a(void* destination, void* source, uint size)
+	internal static unsafe void memmove(void* destination, void* source, uint size)
 	{
 		Buffer.MemoryCopy(source, destination, size, size);
 	}
@@ -188,7 +188,7 @@ internal partial class Module1
 
 	internal static unsafe char* a(int text, uint length)
 	{
-		byte* copy = (byte*)aqy(length + 6);
+		byte* copy = (byte*)malloc(length + 6);
 		if (copy == null)
 		{
 			return null;
