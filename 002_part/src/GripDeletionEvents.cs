@@ -41,9 +41,8 @@ public class GripDeletionEvents
     
     internal static void NotifyGripsDeleted(MRhinoBrepObject brepObject, List<MRhinoGripObject> grips, MRhinoGripObject grip)
     {
-        EventHandler<GripDeletedEventArgs> handler;
         GripDeletedEventArgs args = new GripDeletedEventArgs(grips, grip);
-        handler = deletedHandler;
+        EventHandler<GripDeletedEventArgs> handler = deletedHandler;
         if (handler != null)
         {
             handler(brepObject, args);
